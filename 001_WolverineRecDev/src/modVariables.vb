@@ -1,0 +1,9 @@
+Imports System.Diagnostics
+Module modVariables
+    ''' <summary>
+    ''' Created once on first module access; every caller shares this instance.
+    ''' </summary>
+    Public Main As New WolverineRecDev
+    Friend x As New Process
+
+End Module
