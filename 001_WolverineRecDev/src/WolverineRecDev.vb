@@ -357,6 +357,7 @@ Public Class WolverineRecDev
         ' Needs MyDir, and must come before RegSoftware, which runs WritePath.
         DeclarePaths()
         RegSoftware()
+        If myStatus = WRD_Status.CannotWork Then Exit Sub
         myStatus = WRD_Status.ReadyToWork
 
         RaiseEvent WRD_OnStatusChange(WRD_Status.ReadyToWork)
@@ -1583,6 +1584,18 @@ PROC_MUSIC_ERROR:
     End Sub
 
     ''' <summary>
+    ''' Inside this UserControl, Left and Right would bind to Control.Left and Control.Right; these
+    ''' two give the string functions back to the code of this class.
+    ''' </summary>
+    Private Shadows Function Left(ByVal Str As String, ByVal Length As Integer) As String
+        Return Strings.Left(Str, Length)
+    End Function
+
+    Private Shadows Function Right(ByVal Str As String, ByVal Length As Integer) As String
+        Return Strings.Right(Str, Length)
+    End Function
+
+    ''' <summary>
     ''' Removes the characters cmd treats specially: &amp; | &lt; &gt; ^ " %. Example: "1,0,0 &amp;
     ''' x" becomes "1,0,0  x". Finalize, EraseFast and the disc-info command pass their bus ID
     ''' through this.
@@ -2168,6 +2181,7 @@ NO_ASPI:
             End If
         Next
         IndexToReDimArrays = i - 1
+        DeepDevices(i).CompleteString = Replace(StringToProcess, vbTab, " ", 1, , CompareMethod.Text)
         Temp = StringToProcess
         ThisTab = InStr(ThisTab, Temp, vbTab, CompareMethod.Text)
         Temp = Left(Temp, InStr(ThisTab, Temp, vbTab, CompareMethod.Text) - 1)
