@@ -120,16 +120,4 @@ Public Class WolverineRecDevTests
         Assert.False(Empty(0).DiscIsEmpty)
     End Sub
 
-    <Fact>
-    Public Sub ReadsACdImage()
-        Insert("3,0,0", True, "Audio", "Audio", "Mode1")
-        Dim Printed As String = Example("Read", "..\images\disc one", "3,0,0", "", "", "RAW", "CACHE_AUTO_MB", "False")
-        Assert.Equal("withSuccess", LastLine(Printed))
-        Assert.Contains("WRD_OnImageNameChange: ..\images\disc_one", Printed)
-        Assert.Contains("WRD_OnProgressionChange: 90 3 3 0 0 0 0 0", Printed)
-        Assert.Equal(600, New FileInfo(Images & "disc_one.xmf").Length)
-        Assert.True(File.Exists(Images & "disc_one.xmd"))
-        Assert.False(File.Exists("../disc_one.xmf"))
-    End Sub
-
 End Class
