@@ -14,6 +14,9 @@ Module InternalConsole
     Private HandedOver As Integer
 
     Sub Main()
+        ' The turn starts with this side. A read that meets the file half written gets "", so the
+        ' turn is only ever taken as "1", never as "not 2".
+        SaveSetting(App, Section, "9", "1")
         SaveSetting(App, Section, "0", "0") ' Ready
         WaitUntil(Function() Key("1") = "0") ' Password
         SaveSetting(App, Section, "0", "1") ' PasswordOk
@@ -38,18 +41,18 @@ Module InternalConsole
         ' Mono keeps the section in one file that every SaveSetting reads and writes whole, so
         ' this side writes only while the turn is its own, and hands over only new output.
         While Not Tool.HasExited
-            If Key("9") <> "2" AndAlso Output.Length > HandedOver Then HandOver()
+            If Key("9") = "1" AndAlso Output.Length > HandedOver Then HandOver()
             If Key("8") = "True" Then Tool.Kill()
             Thread.Sleep(50)
         End While
         Reader.Join()
-        WaitUntil(Function() Key("9") <> "2")
+        WaitUntil(Function() Key("9") = "1")
         HandOver()
-        WaitUntil(Function() Key("9") <> "2")
+        WaitUntil(Function() Key("9") = "1")
         SaveSetting(App, Section, "0", "5") ' JobDone
         ' The control reads key 0 only between turns: JobDone stays until it has handed the turn
         ' back, and a moment more.
-        WaitUntil(Function() Key("9") <> "2" AndAlso Key("8") = "True")
+        WaitUntil(Function() Key("9") = "1" AndAlso Key("8") = "True")
         Thread.Sleep(500)
         SaveSetting(App, Section, "0", "6") ' AutoDestructionActivated
     End Sub

@@ -80,6 +80,13 @@ Module DiscTools
         Return File.ReadAllText(Path.Combine(Drives, Id, "DEVICE")).TrimEnd().Split(vbTab)
     End Function
 
+    ''' <summary>
+    ''' CDR, CDRW, DVDR, DVDRAM, DVDplusR or DVDplusRW make a writer.
+    ''' </summary>
+    Private Function Writes(ByVal Id As String) As Boolean
+        Return {2, 3, 5, 6, 7, 8}.Any(Function(C) Device(Id)(C) = "Yes")
+    End Function
+
     Private Function Disc(ByVal Id As String) As String
         Return Path.Combine(Drives, Id, "DISC")
     End Function
@@ -103,9 +110,7 @@ Module DiscTools
         For Each Folder As String In Directory.GetDirectories(Drives).OrderBy(Function(F) F, StringComparer.Ordinal)
             Dim Id As String = Path.GetFileName(Folder)
             Dim Columns() As String = Device(Id)
-            ' CDR, CDRW, DVDR, DVDRAM, DVDplusR and DVDplusRW make a writer.
-            Dim Writer As Boolean = {2, 3, 5, 6, 7, 8}.Any(Function(C) Columns(C) = "Yes")
-            If Args.Contains("/REC") AndAlso Not Writer Then Continue For
+            If Args.Contains("/REC") AndAlso Not Writes(Id) Then Continue For
             If Args.Contains("/PROP") Then
                 Console.WriteLine(Id & vbTab & String.Concat(Columns.Select(Function(C) C & vbTab)))
             Else
@@ -131,7 +136,8 @@ Module DiscTools
             Return
         End If
         Dim Media() As String = File.ReadAllText(Path.Combine(Disc(Id), "MEDIA")).TrimEnd().Split(vbTab)
-        Dim Used As Long = Tracks(Id).Sum(Function(T) New FileInfo(T).Length)
+        Dim OnDisc() As String = Tracks(Id)
+        Dim Used As Long = OnDisc.Sum(Function(T) New FileInfo(T).Length)
         Console.WriteLine("The inserted disc type " & Media(0) & " (" & Media(1) & ")")
         If Used = 0 Then
             Console.WriteLine("The inserted disc is empty !")
@@ -139,9 +145,9 @@ Module DiscTools
             Return
         End If
         Console.WriteLine("Disc capacity is " & Capacity(If(Closed(Id), 0, CLng(Media(2)) - Used)))
-        Console.WriteLine("DiscInfo:: TOC valid: " & If(Closed(Id), "Yes", "No") & ", Number of Sessions: 1, Number of Tracks: " & Tracks(Id).Length)
+        Console.WriteLine("DiscInfo:: TOC valid: " & If(Closed(Id), "Yes", "No") & ", Number of Sessions: 1, Number of Tracks: " & OnDisc.Length)
         Dim Lba As Long = 0
-        For Each T As String In Tracks(Id)
+        For Each T As String In OnDisc
             Dim Length As Long = New FileInfo(T).Length
             Dim Type As String = Path.GetExtension(T).Substring(1)
             Dim SectorSize As Integer = If(Type = "Audio", 2352, 2048)
@@ -236,7 +242,7 @@ Module DiscTools
         End If
         Dim Writers() As String = {Argument(Args, "/ID="), Argument(Args, "/ID2=")}.Where(Function(W) W IsNot Nothing).ToArray()
         For Each Id As String In Writers
-            If Not {2, 3, 5, 6, 7, 8}.Any(Function(C) Device(Id)(C) = "Yes") Then
+            If Not Writes(Id) Then
                 Console.WriteLine("This device is unable to burn")
                 Console.WriteLine("Exiting with failure")
                 Return
