@@ -173,11 +173,12 @@ Module DiscTools
             Console.WriteLine("Exiting with failure")
             Return
         End If
+        Dim Pause As Integer = StepTime(Id)
         Using Data As FileStream = File.Create(OnDisk(Image) & If(CdImage, ".xmf", ""))
             For Index As Integer = 0 To Source.Length - 1
                 For Percent As Integer = 0 To 90 Step 10
                     Console.WriteLine("Processing track " & Index + 1 & " of " & Source.Length & ", completed: " & Percent & "%")
-                    Thread.Sleep(StepTime(Id))
+                    Thread.Sleep(Pause)
                 Next
                 Dim Bytes() As Byte = File.ReadAllBytes(Source(Index))
                 Data.Write(Bytes, 0, Bytes.Length)
@@ -257,11 +258,12 @@ Module DiscTools
                 Return
             End If
         Next
+        Dim Pause As Integer = Writers.Max(Function(W) StepTime(W))
         For Each T As Track In Source
             If Announce Then Console.WriteLine("Writing " & T.Name)
             For Percent As Integer = 0 To 90 Step 10
                 Console.WriteLine(If(Writers.Length = 1, Percent & "%", "1:" & Percent & "% 2:" & Percent & "%"))
-                Thread.Sleep(Writers.Max(Function(W) StepTime(W)))
+                Thread.Sleep(Pause)
             Next
             For Each Id As String In Writers
                 File.WriteAllBytes(Path.Combine(Disc(Id), Format(Tracks(Id).Length + 1, "00") & "." & T.Type), T.Bytes)
