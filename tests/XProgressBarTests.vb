@@ -48,7 +48,10 @@ Public Class XProgressBarTests
                       Assert.Equal({Color.Blue, Color.Black}.Select(Function(C) C.ToArgb()), {Shot.GetPixel(5, 24), Shot.GetPixel(5, 72)}.Select(Function(C) C.ToArgb()))
                       .SetNewValue(0, Color.Blue)
                       Assert.Equal(Color.Black.ToArgb(), Screenshot(Form.XProgressBar).GetPixel(5, 24).ToArgb())
-                      Assert.Equal(11, .Value)
+                      ' And the timer draws no dot again.
+                      Pump(500)
+                      Assert.Equal({Color.Black, Color.Black}.Select(Function(C) C.ToArgb()), {Screenshot(Form.XProgressBar).GetPixel(5, 24), Screenshot(Form.XProgressBar).GetPixel(5, 9)}.Select(Function(C) C.ToArgb()))
+                      Assert.Equal(0, .Value)
                   End With
               End Sub)
     End Sub

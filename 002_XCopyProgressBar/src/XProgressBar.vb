@@ -88,6 +88,7 @@ Public Class XProgressBar
 
         ' The 5 px outline spans 160 by 180, matching the designed control size of 161 by 181.
         Dim XPen As New Pen(OutLineColor, 5)
+        Dim XGraphics As Graphics = Me.CreateGraphics
 
         Dim InnerPen As Pen
 
@@ -103,7 +104,7 @@ Public Class XProgressBar
         xWidth = 160
         yWidth = 180
 
-        Me.CreateGraphics.DrawRectangle(XPen, StartX, StartY, xWidth, yWidth)
+        XGraphics.DrawRectangle(XPen, StartX, StartY, xWidth, yWidth)
 
         'inner lines color
         InnerPen = New Pen(InLineColor, 1)
@@ -118,28 +119,28 @@ Public Class XProgressBar
 
         EndX = 16
         EndY = 180
-        Me.CreateGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
+        XGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
 
         StartX = 32
         StartY = 0
 
         EndX = 32
         EndY = 160
-        Me.CreateGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
+        XGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
 
         StartX = 48
         StartY = 0
 
         EndX = 48
         EndY = 160
-        Me.CreateGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
+        XGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
 
         StartX = 64
         StartY = 0
 
         EndX = 64
         EndY = 160
-        Me.CreateGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
+        XGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
 
         StartX = 80
         StartY = 0
@@ -147,7 +148,7 @@ Public Class XProgressBar
         EndX = 80
         EndY = 160
 
-        Me.CreateGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
+        XGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
 
         StartX = 96
         StartY = 0
@@ -155,7 +156,7 @@ Public Class XProgressBar
         EndX = 96
         EndY = 160
 
-        Me.CreateGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
+        XGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
 
         StartX = 112
         StartY = 0
@@ -163,7 +164,7 @@ Public Class XProgressBar
         EndX = 112
         EndY = 160
 
-        Me.CreateGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
+        XGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
 
         StartX = 128
         StartY = 0
@@ -171,7 +172,7 @@ Public Class XProgressBar
         EndX = 128
         EndY = 160
 
-        Me.CreateGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
+        XGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
 
         StartX = 144
         StartY = 0
@@ -179,7 +180,7 @@ Public Class XProgressBar
         EndX = 144
         EndY = 160
 
-        Me.CreateGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
+        XGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
 
 
         'rows
@@ -191,7 +192,7 @@ Public Class XProgressBar
         EndX = 160
         EndY = 16
 
-        Me.CreateGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
+        XGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
 
         StartX = 0
         StartY = 32
@@ -199,7 +200,7 @@ Public Class XProgressBar
         EndX = 160
         EndY = 32
 
-        Me.CreateGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
+        XGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
 
         StartX = 0
         StartY = 48
@@ -207,7 +208,7 @@ Public Class XProgressBar
         EndX = 160
         EndY = 48
 
-        Me.CreateGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
+        XGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
 
         StartX = 0
         StartY = 64
@@ -215,7 +216,7 @@ Public Class XProgressBar
         EndX = 160
         EndY = 64
 
-        Me.CreateGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
+        XGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
 
         StartX = 0
         StartY = 80
@@ -223,7 +224,7 @@ Public Class XProgressBar
         EndX = 160
         EndY = 80
 
-        Me.CreateGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
+        XGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
 
         StartX = 0
         StartY = 96
@@ -231,7 +232,7 @@ Public Class XProgressBar
         EndX = 160
         EndY = 96
 
-        Me.CreateGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
+        XGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
 
         StartX = 0
         StartY = 112
@@ -239,7 +240,7 @@ Public Class XProgressBar
         EndX = 160
         EndY = 112
 
-        Me.CreateGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
+        XGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
 
         StartX = 0
         StartY = 128
@@ -247,7 +248,7 @@ Public Class XProgressBar
         EndX = 160
         EndY = 128
 
-        Me.CreateGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
+        XGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
 
         StartX = 0
         StartY = 144
@@ -255,7 +256,7 @@ Public Class XProgressBar
         EndX = 160
         EndY = 144
 
-        Me.CreateGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
+        XGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
 
         StartX = 0
         StartY = 160
@@ -263,9 +264,10 @@ Public Class XProgressBar
         EndX = 160
         EndY = 160
 
-        Me.CreateGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
+        XGraphics.DrawLine(InnerPen, StartX, StartY, EndX, EndY)
 
 
+        XGraphics.Dispose()
         XPen.Dispose()
         InnerPen.Dispose()
 
@@ -604,9 +606,9 @@ Public Class XProgressBar
             Exit Sub
         End If
 
-        ' Zero only clears what is drawn. Value keeps its old number, so the next tick draws the
-        ' same dots again.
+        ' Zero clears what is drawn and sets Value back to 0, so the next tick draws no dots.
         If NewValue = 0 Then
+            Value = 0
             Me.Refresh()
             Exit Sub
         End If
@@ -651,11 +653,13 @@ Public Class XProgressBar
 
         ' Draws dots 1 to Value, so every dot at or below the latest one is shown, including ones
         ' coloured in earlier calls.
+        Dim XGraphics As Graphics = Me.CreateGraphics
         For I = 1 To Value
             XPen.Color = Values(I).ForeColor
-            Me.CreateGraphics.DrawEllipse(XPen, Values(I).X, Values(I).Y, 8, 8)
+            XGraphics.DrawEllipse(XPen, Values(I).X, Values(I).Y, 8, 8)
         Next
 
+        XGraphics.Dispose()
         XPen.Dispose()
 
     End Sub
