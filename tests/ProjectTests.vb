@@ -24,10 +24,10 @@ Public Class ProjectTests
                                                Shown = Form.XProgressBar.Value
                                            End Sub)
         Assert.Equal("withSuccess", LastLine(Printed))
-        ' The example's XProgressBar follows the reading percentage: 90 lights dot 91.
-        Assert.Equal(91, Shown)
+        ' The example's XProgressBar follows the reading percentage: 100 lights dot 101.
+        Assert.Equal(101, Shown)
         Assert.Contains("WRD_OnImageNameChange: ..\images\disc_one", Printed)
-        Assert.Contains("WRD_OnProgressionChange: 90 3 3 0 0 0 0 0", Printed)
+        Assert.Contains("WRD_OnProgressionChange: 100 3 3 0 0 0 0 0", Printed)
         Assert.Equal(600, New FileInfo(Images & "disc_one.xmf").Length)
         Assert.True(File.Exists(Images & "disc_one.xmd"))
         Assert.False(File.Exists("../disc_one.xmf"))
@@ -38,7 +38,7 @@ Public Class ProjectTests
         Insert("3,0,0", True, "Mode1")
         Dim Printed As String = Example("ReadDVD", "..\images\movie", "3,0,0", "", "", "NORAW_DVD", "CACHE_AUTO_MB", "False")
         Assert.Equal("withSuccess", LastLine(Printed))
-        Assert.Contains("WRD_OnProgressionChange: 90 0 0 0 0 0 0 0", Printed)
+        Assert.Contains("WRD_OnProgressionChange: 100 0 0 0 0 0 0 0", Printed)
         Assert.Equal(New String("A"c, 100), File.ReadAllText(Images & "movie.dvd"))
     End Sub
 
@@ -56,7 +56,7 @@ Public Class ProjectTests
         Insert("1,0,0", False)
         Dim Printed As String = Example("Write", "..\images\disc_one.xmd", "", "1,0,0", "", "RAW", "CACHE_32_MB", "False")
         Assert.Equal("withSuccess", LastLine(Printed))
-        Assert.Contains("WRD_OnProgressionChange: 0 0 0 0 0 90 0 0", Printed)
+        Assert.Contains("WRD_OnProgressionChange: 0 0 0 0 0 100 0 0", Printed)
         Assert.Equal(DiscIn("3,0,0"), DiscIn("1,0,0") & " CLOSED=")
     End Sub
 
@@ -66,7 +66,7 @@ Public Class ProjectTests
         Insert("1,0,0", False)
         Dim Printed As String = Example("WriteDVD", "..\images\movie.dvd", "", "1,0,0", "", "NORAW_DVD", "CACHE_AUTO_MB", "False")
         Assert.Equal("withSuccess", LastLine(Printed))
-        Assert.Contains("WRD_OnProgressionChange: 0 0 0 0 0 90 0 0", Printed)
+        Assert.Contains("WRD_OnProgressionChange: 0 0 0 0 0 100 0 0", Printed)
         Assert.Equal("01.Mode1=DVD DATA CLOSED=", DiscIn("1,0,0"))
     End Sub
 
@@ -86,7 +86,7 @@ Public Class ProjectTests
         Insert("2,0,0", False)
         Dim Printed As String = Example("DualWrite", "..\images\disc_one.xmd", "", "1,0,0", "2,0,0", "RAW", "CACHE_AUTO_MB", "False")
         Assert.Equal("withSuccess", LastLine(Printed))
-        Assert.Contains("WRD_OnProgressionChange: 0 0 0 0 0 90 90 0", Printed)
+        Assert.Contains("WRD_OnProgressionChange: 0 0 0 0 0 100 100 0", Printed)
         Assert.Equal(DiscIn("3,0,0"), DiscIn("1,0,0") & " CLOSED=")
         Assert.Equal(DiscIn("1,0,0"), DiscIn("2,0,0"))
     End Sub
@@ -171,7 +171,7 @@ Public Class ProjectTests
                                                                                                   End Sub
                                           Form.Run({"Read", "..\images\disc one", "3,0,0", "", "", "RAW", "CACHE_AUTO_MB", "False"})
                                       End Sub)
-        ' Reading all three tracks takes twelve seconds at this speed.
+        ' Reading all three tracks takes thirteen seconds at this speed.
         Assert.InRange(Took.ElapsedMilliseconds, 0, 9000)
         Assert.Equal("withGeneralFailure", LastLine(Printed))
         Assert.Equal("6", GetSetting("WolverineRecDev", "0", "0"))
@@ -184,6 +184,9 @@ Public Class ProjectTests
         File.WriteAllText(Images & "x.xmf", "abc")
         Insert("2,0,0", False)
         Assert.Equal("withUnitReadyFailed", LastLine(Example("Read", "..\images\disc one", "3,0,0", "", "", "RAW", "CACHE_AUTO_MB", "False")))
+        ' The image read fine, but its folder is not there to move it into.
+        Insert("3,0,0", True, "Mode1")
+        Assert.Equal("withGeneralFailure", LastLine(Example("ReadISO", "..\no folder\movie", "3,0,0", "", "", "NORAW_ISO", "CACHE_AUTO_MB", "False")))
         Assert.Equal("withCorruptedImageFile", LastLine(Example("Write", "..\images\missing.xmd", "", "2,0,0", "", "RAW", "CACHE_AUTO_MB", "False")))
         Assert.Equal("withUnitReadyFailed", LastLine(Example("Write", "..\images\x.xmd", "", "1,0,0", "", "RAW", "CACHE_AUTO_MB", "False")))
         Assert.Equal("withUnableToBurn", LastLine(Example("Write", "..\images\x.xmd", "", "3,0,0", "", "RAW", "CACHE_AUTO_MB", "False")))

@@ -22,7 +22,11 @@ Public Class WolverineRecDevTests
         File.Move("WOLVERINERECDEV/INFO.EXE", "INFO.EXE.AWAY")
         Try
             Dim Devices() As Recorder.WRD_Devices = {}
-            Dim Printed As String = Shown(Sub(Form) Devices = Form.WolverineRecDev.WRD_GetDevices())
+            Dim Printed As String = Shown(Sub(Form)
+                                              Devices = Form.WolverineRecDev.WRD_GetDevices()
+                                              Form.Run({"EraseFast", "", "", "1,0,0", "", "RAW", "CACHE_AUTO_MB", "False"})
+                                          End Sub)
+            Assert.Equal("withGeneralFailure", LastLine(Printed))
             Assert.Contains("WRD_OnError", Printed)
             Assert.Contains("WRD_OnStatusChange: CannotWork", Printed)
             Assert.Contains("WRD_OnError: 5 Unable To Continue", Printed)
@@ -30,6 +34,13 @@ Public Class WolverineRecDevTests
         Finally
             File.Move("INFO.EXE.AWAY", "WOLVERINERECDEV/INFO.EXE")
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub AControlNeverShownIsDisposedAtOnce()
+        Dim Worker As New Threading.Thread(Sub() Call New Recorder().Dispose()) With {.IsBackground = True}
+        Worker.Start()
+        Assert.True(Worker.Join(10000))
     End Sub
 
     <Fact>

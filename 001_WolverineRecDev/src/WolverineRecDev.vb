@@ -26,7 +26,7 @@ Public Class WolverineRecDev
     Dim myCommand As String
     Dim myFreeFile As Integer
     Dim myBox As String = New String(Chr(0), 32768)
-    Dim myStatus As WRD_Status
+    Dim myStatus As WRD_Status = WRD_Status.CannotWork
     Dim MyDir As String
     Dim TempDir As String
     Dim EngineDir As String
@@ -566,7 +566,7 @@ NO_READ_TURN:
         On Error GoTo NO_PROJ2
         If myStatus = WRD_Status.CannotWork Then
             RaiseEvent WRD_OnError(3, "Internal Error", "Cannot Create Engine")
-            Exit Function
+            Return WRD_ProjectEXITing.withGeneralFailure
         End If
         Dim FileNumber As Integer
         Dim myScanLine As String
@@ -934,7 +934,7 @@ NO_PROJ2:
         myStatus = WRD_Status.CannotWork
         Err.Clear()
         ConsoleAutoDestructionEvent()
-        Return WRD_ProjectEXITing.withSuccess
+        Return WRD_ProjectEXITing.withGeneralFailure
     End Function
 
     ''' <summary>
@@ -1081,11 +1081,12 @@ CONS_ERROR:
             End If
         End If
 
-        ' Looks at the two characters before the last "%". Example: "...45%" gives "45". "... 7%"
-        ' gives " 7", whose first character is not a digit, so the one-digit branch takes "7".
+        ' Looks at the two characters before the last "%", three for "100%". Example: "...45%"
+        ' gives "45". "... 7%" gives " 7", whose first character is not a digit, so the one-digit
+        ' branch takes "7".
         If InStrRev(myReadBox, "%", , CompareMethod.Text) >= 1 Then
             myValue = Left(myReadBox, InStrRev(myReadBox, "%", , CompareMethod.Text) - 1)
-            myValue = Right(myValue, 2)
+            myValue = Right(myValue, If(Right(myValue, 3) = "100", 3, 2))
             If IsNumeric(Left(myValue, 1)) Then
                 'First Case xx%
                 myValue = LTrim(myValue)
@@ -1156,7 +1157,7 @@ PR_READ_ERR:
         On Error GoTo PR_WRITE_ERR
         If InStrRev(myWriteBox, "%", , CompareMethod.Text) >= 1 Then
             Temp = Left(myWriteBox, InStrRev(myWriteBox, "%", , CompareMethod.Text) - 1)
-            Temp = Right(Temp, 2)
+            Temp = Right(Temp, If(Right(Temp, 3) = "100", 3, 2))
             If IsNumeric(Left(Temp, 1)) Then
                 'First Case xx%
                 myValue = CInt(Temp)
@@ -1212,7 +1213,7 @@ PR_WRITE_ERR:
 
     ''' <summary>
     ''' Two writers report as "1:" and "2:" followed by their percentage. Example: "1:45% 2:38%"
-    ''' sets Writing1Value 45 and Writing2Value 38. Only the three characters after the colon are
+    ''' sets Writing1Value 45 and Writing2Value 38. Only the four characters after the colon are
     ''' examined, and they must include the "%".
     ''' </summary>
     Private Sub ProcessDualWrite(ByVal myWriteBox As String)
@@ -1227,7 +1228,7 @@ PR_WRITE_ERR:
                 If InStrRev(myWriteBox, "%", , CompareMethod.Text) > InStrRev(myWriteBox, "1:", , CompareMethod.Text) Then
                     Temp = Right(myWriteBox, Len(myWriteBox) - (InStrRev(myWriteBox, "1:", , CompareMethod.Text) + 1))
                     If Len(Temp) >= 3 Then
-                        Temp = Left(Temp, 3)
+                        Temp = Left(Temp, 4)
                         If InStr(Temp, "%", CompareMethod.Text) >= 1 Then
                             Temp = Left(Temp, InStr(Temp, "%") - 1)
                             If IsNumeric(Temp) Then
@@ -1243,7 +1244,7 @@ PR_WRITE_ERR:
                 If InStrRev(myWriteBox, "%", , CompareMethod.Text) > InStrRev(myWriteBox, "2:", , CompareMethod.Text) Then
                     Temp = Right(myWriteBox, Len(myWriteBox) - (InStrRev(myWriteBox, "2:", , CompareMethod.Text) + 1))
                     If Len(Temp) >= 3 Then
-                        Temp = Left(Temp, 3)
+                        Temp = Left(Temp, 4)
                         If InStr(Temp, "%", CompareMethod.Text) >= 1 Then
                             Temp = Left(Temp, InStr(Temp, "%") - 1)
                             If IsNumeric(Temp) Then
@@ -1301,7 +1302,7 @@ PR_WRITE_ERR:
                 RaiseEvent WRD_OnProgressionChange(Progression.PROGR_ReadingValue, Progression.PROGR_ReadingTrackNumber, Progression.PROGR_ReadingTotalTracks, Progression.PROGR_ReadingDvdSection, Progression.PROGR_ReadingTotalDvdSections, Progression.PROGR_Writing1Value, Progression.PROGR_Writing2Value, Progression.PROGR_Writing1Speed)
             Else
                 Temp = Left(myMusicWriteBox, InStrRev(myMusicWriteBox, "%", , CompareMethod.Text) - 1)
-                Temp = Right(Temp, 2)
+                Temp = Right(Temp, If(Right(Temp, 3) = "100", 3, 2))
                 If IsNumeric(Left(Temp, 1)) Then
                     'First Case xx%
                     myValue = CInt(Temp)
@@ -1382,7 +1383,7 @@ PROC_MUSIC_ERROR:
                         RaiseEvent WRD_OnProgressionChange(Progression.PROGR_ReadingValue, Progression.PROGR_ReadingTrackNumber, Progression.PROGR_ReadingTotalTracks, Progression.PROGR_ReadingDvdSection, Progression.PROGR_ReadingTotalDvdSections, Progression.PROGR_Writing1Value, Progression.PROGR_Writing2Value, Progression.PROGR_Writing1Speed)
                     Else
                         Temp = Left(myMusicWriteBox, InStrRev(myMusicWriteBox, "%", , CompareMethod.Text) - 1)
-                        Temp = Right(Temp, 2)
+                        Temp = Right(Temp, If(Right(Temp, 3) = "100", 3, 2))
                         If IsNumeric(Left(Temp, 1)) Then
                             'First Case xx%
                             myValue = CInt(Temp)

@@ -176,7 +176,7 @@ Module DiscTools
         Dim Pause As Integer = StepTime(Id)
         Using Data As FileStream = File.Create(OnDisk(Image) & If(CdImage, ".xmf", ""))
             For Index As Integer = 0 To Source.Length - 1
-                For Percent As Integer = 0 To 90 Step 10
+                For Percent As Integer = 0 To 100 Step 10
                     Console.WriteLine("Processing track " & Index + 1 & " of " & Source.Length & ", completed: " & Percent & "%")
                     Thread.Sleep(Pause)
                 Next
@@ -261,7 +261,7 @@ Module DiscTools
         Dim Pause As Integer = Writers.Max(Function(W) StepTime(W))
         For Each T As Track In Source
             If Announce Then Console.WriteLine("Writing " & T.Name)
-            For Percent As Integer = 0 To 90 Step 10
+            For Percent As Integer = 0 To 100 Step 10
                 Console.WriteLine(If(Writers.Length = 1, Percent & "%", "1:" & Percent & "% 2:" & Percent & "%"))
                 Thread.Sleep(Pause)
             Next
