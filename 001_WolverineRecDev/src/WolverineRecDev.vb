@@ -348,7 +348,7 @@ Public Class WolverineRecDev
         SaveSetting(myApp, "xSection", "xKey", "xValue")
         ' Makes sure section 0 exists. KillConsoleRegs deletes that section, and DeleteSetting
         ' raises when the section is absent.
-        SaveSetting(myApp, 0, "xKey", "xValue")
+        SaveSetting(myApp, mySectionEnum.Console, "xKey", "xValue")
         myStatus = WRD_Status.Initializing
         ' Kept at 32x32 to match the logo. Resize enforces the same size.
         Me.Height = 32
@@ -464,8 +464,8 @@ NO_SHORT_PATH:
     ''' </summary>
     Private Sub ConsoleAutoDestructionEvent()
         On Error GoTo NO_CLOSE_CONSOLE
-        SaveSetting(myApp, 0, 8, True)
-        While (GetSetting(myApp, 0, 0, 6) <> 6)
+        SaveSetting(myApp, mySectionEnum.Console, myKeyEnum.AutoDestruction, True)
+        While (GetSetting(myApp, mySectionEnum.Console, myKeyEnum.Server, ServerStatusEnum.AutoDestructionActivated) <> ServerStatusEnum.AutoDestructionActivated)
             Application.DoEvents()
         End While
         Thread.Sleep(1500)
@@ -482,7 +482,7 @@ NO_CLOSE_CONSOLE:
     ''' </summary>
     Private Sub KillConsoleRegs()
         On Error GoTo NO_CLOSE_CONSOLE
-        DeleteSetting(myApp, 0)
+        DeleteSetting(myApp, mySectionEnum.Console)
         Exit Sub
 NO_CLOSE_CONSOLE:
         RaiseEvent WRD_OnError(Err.Number, Err.Description, "Cannot destroy internal console.")
@@ -505,8 +505,8 @@ NO_CLOSE_CONSOLE:
         x.Start()
         x.PriorityClass = ProcessPriorityClass.Normal
         AuthenticateConsole("28071974")
-        SaveSetting(myApp, 0, 1, 0)
-        While GetSetting(myApp, 0, 0, 7) <> 1
+        SaveSetting(myApp, mySectionEnum.Console, myKeyEnum.Client, ClientStatusEnum.Password)
+        While GetSetting(myApp, mySectionEnum.Console, myKeyEnum.Server, ServerStatusEnum.Empty) <> ServerStatusEnum.PasswordOk
             Application.DoEvents()
         End While
         Exit Sub
@@ -525,12 +525,12 @@ NO_INIT_CONSOLE:
     ''' </summary>
     Private Sub AuthenticateConsole(ByVal Password As String)
         On Error GoTo NO_REG_CONSOLE
-        While (GetSetting(myApp, 0, 0, 7) <> 0)
+        While (GetSetting(myApp, mySectionEnum.Console, myKeyEnum.Server, ServerStatusEnum.Empty) <> ServerStatusEnum.Ready)
             Application.DoEvents()
         End While
-        SaveSetting(myApp, 0, 2, "28071974")
-        SaveSetting(myApp, 0, 1, 0)
-        While (GetSetting(myApp, 0, 0, 7) <> 1)
+        SaveSetting(myApp, mySectionEnum.Console, myKeyEnum.Password, Password)
+        SaveSetting(myApp, mySectionEnum.Console, myKeyEnum.Client, ClientStatusEnum.Password)
+        While (GetSetting(myApp, mySectionEnum.Console, myKeyEnum.Server, ServerStatusEnum.Empty) <> ServerStatusEnum.PasswordOk)
             Application.DoEvents()
         End While
         Exit Sub
@@ -548,7 +548,7 @@ NO_REG_CONSOLE:
     ''' </summary>
     Private Function CheckReadTurn() As ReadTurnEnum
         On Error GoTo NO_READ_TURN
-        Return CInt(GetSetting(myApp, 0, 9, 0))
+        Return CInt(GetSetting(myApp, mySectionEnum.Console, myKeyEnum.ReadTurn, ReadTurnEnum.Empty))
 NO_READ_TURN:
         RaiseEvent WRD_OnError(Err.Number, Err.Description, "Cannot communicate with internal console.")
         RaiseEvent WRD_OnStatusChange(WRD_Status.CannotWork)
@@ -808,17 +808,17 @@ NO_READ_TURN:
         ' Must come before the command keys are written, because StartConsole wipes section 0.
         StartConsole()
         'Please Write To All Registration Keys In the Following Order
-        SaveSetting(myApp, 0, 3, ExecuteParameters.EXPARAM_AppToExecute)
-        SaveSetting(myApp, 0, 4, ExecuteParameters.EXPARAM_Arguments)
+        SaveSetting(myApp, mySectionEnum.Console, myKeyEnum.SourceFile, ExecuteParameters.EXPARAM_AppToExecute)
+        SaveSetting(myApp, mySectionEnum.Console, myKeyEnum.Arguments, ExecuteParameters.EXPARAM_Arguments)
         ' CStr on the enum stores its number, 32 for Normal, not the member name.
-        SaveSetting(myApp, 0, 6, CStr(ExecuteParameters.EXPARAM_PriorityClass))
-        SaveSetting(myApp, 0, 7, ExecuteParameters.EXPARAM_Boost)
-        SaveSetting(myApp, 0, 1, 1)
+        SaveSetting(myApp, mySectionEnum.Console, myKeyEnum.Priority, CStr(ExecuteParameters.EXPARAM_PriorityClass))
+        SaveSetting(myApp, mySectionEnum.Console, myKeyEnum.Boost, ExecuteParameters.EXPARAM_Boost)
+        SaveSetting(myApp, mySectionEnum.Console, myKeyEnum.Client, ClientStatusEnum.Commands)
         ' Wait for CommandsOk (2), then request Start (2) in the client key.
-        While GetSetting(myApp, 0, 0, 7) <> 2
+        While GetSetting(myApp, mySectionEnum.Console, myKeyEnum.Server, ServerStatusEnum.Empty) <> ServerStatusEnum.CommandsOk
             Application.DoEvents()
         End While
-        SaveSetting(myApp, 0, 1, 2)
+        SaveSetting(myApp, mySectionEnum.Console, myKeyEnum.Client, ClientStatusEnum.Start)
         ' Console output is read on a second thread while this thread keeps pumping messages.
         ' Events raised by that thread run their handlers on it, not on the UI thread.
         Dim p As New System.Threading.Thread(AddressOf ReadConsole)
@@ -964,7 +964,7 @@ GET_DEV_ID:
     Private Sub ReadConsole()
         On Error GoTo CONS_ERROR
 
-        While GetSetting(myApp, 0, 0, 7) <> 5
+        While GetSetting(myApp, mySectionEnum.Console, myKeyEnum.Server, ServerStatusEnum.Empty) <> ServerStatusEnum.JobDone
             ReadConsoleNow()
             Application.DoEvents()
         End While
@@ -986,7 +986,7 @@ CONS_ERROR:
         ' The JobDone check keeps this wait from hanging when the server ends without passing the
         ' turn.
         While CheckReadTurn() <> ReadTurnEnum.Client
-            If GetSetting(myApp, 0, 0, 7) = 5 Then
+            If GetSetting(myApp, mySectionEnum.Console, myKeyEnum.Server, ServerStatusEnum.Empty) = ServerStatusEnum.JobDone Then
                 Exit While
             End If
             Application.DoEvents()
@@ -994,7 +994,7 @@ CONS_ERROR:
         myBox = ""
         ' An absent Box key yields an empty string, which the parsers treat as no progress and no
         ' exit text.
-        myBox = GetSetting(myApp, 0, 10, myBox)
+        myBox = GetSetting(myApp, mySectionEnum.Console, myKeyEnum.Box, myBox)
         Application.DoEvents()
         If ProjectType = WRD_ProjectType.Read Or ProjectType = WRD_ProjectType.ReadDVD Or ProjectType = WRD_ProjectType.ReadISO Then
             ProcessRead(myBox)
@@ -1013,7 +1013,7 @@ CONS_ERROR:
         End If
 
         ' Hands the turn back to the server (Server = 1).
-        SaveSetting(myApp, 0, 9, 1)
+        SaveSetting(myApp, mySectionEnum.Console, myKeyEnum.ReadTurn, ReadTurnEnum.Server)
         Application.DoEvents()
         Exit Sub
 CONS_ERROR:
