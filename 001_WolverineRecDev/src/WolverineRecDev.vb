@@ -568,12 +568,9 @@ NO_READ_TURN:
             RaiseEvent WRD_OnError(3, "Internal Error", "Cannot Create Engine")
             Return WRD_ProjectEXITing.withGeneralFailure
         End If
-        Dim FileNumber As Integer
         Dim myScanLine As String
         Dim ScanFileNumber As Integer
-        Dim FileSystemObject As New Scripting.FileSystemObject
         myScanLine = New String(Chr(0), 32000)
-        FileNumber = FreeFile()
         'Popolate Special EXPARAM_ImagePath To Avoid Auto Naming on Read/Write
         ProjectEXITing = WRD_ProjectEXITing.withGeneralFailure
         ExecuteParameters.EXPARAM_Arguments = ""
@@ -1152,7 +1149,6 @@ PR_READ_ERR:
     ''' raised.
     ''' </summary>
     Private Sub ProcessWrite(ByVal myWriteBox As String)
-        Dim myValue As Integer
         Dim Temp As String
         On Error GoTo PR_WRITE_ERR
         If InStrRev(myWriteBox, "%", , CompareMethod.Text) >= 1 Then
@@ -1160,19 +1156,16 @@ PR_READ_ERR:
             Temp = Right(Temp, If(Right(Temp, 3) = "100", 3, 2))
             If IsNumeric(Left(Temp, 1)) Then
                 'First Case xx%
-                myValue = CInt(Temp)
-                Progression.PROGR_Writing1Value = myValue
+                Progression.PROGR_Writing1Value = CInt(Temp)
                 RaiseEvent WRD_OnProgressionChange(Progression.PROGR_ReadingValue, Progression.PROGR_ReadingTrackNumber, Progression.PROGR_ReadingTotalTracks, Progression.PROGR_ReadingDvdSection, Progression.PROGR_ReadingTotalDvdSections, Progression.PROGR_Writing1Value, Progression.PROGR_Writing2Value, Progression.PROGR_Writing1Speed)
             Else
                 If IsNumeric(Right(Temp, 1)) Then
                     'Second Case x% or Third Case x nm%
                     Temp = Right(Temp, 1)
-                    myValue = CInt(Temp)
-                    Progression.PROGR_Writing1Value = myValue
+                    Progression.PROGR_Writing1Value = CInt(Temp)
                     RaiseEvent WRD_OnProgressionChange(Progression.PROGR_ReadingValue, Progression.PROGR_ReadingTrackNumber, Progression.PROGR_ReadingTotalTracks, Progression.PROGR_ReadingDvdSection, Progression.PROGR_ReadingTotalDvdSections, Progression.PROGR_Writing1Value, Progression.PROGR_Writing2Value, Progression.PROGR_Writing1Speed)
                 Else
-                    myValue = 0
-                    Progression.PROGR_Writing1Value = myValue
+                    Progression.PROGR_Writing1Value = 0
                     RaiseEvent WRD_OnProgressionChange(Progression.PROGR_ReadingValue, Progression.PROGR_ReadingTrackNumber, Progression.PROGR_ReadingTotalTracks, Progression.PROGR_ReadingDvdSection, Progression.PROGR_ReadingTotalDvdSections, Progression.PROGR_Writing1Value, Progression.PROGR_Writing2Value, Progression.PROGR_Writing1Speed)
                 End If
             End If
@@ -1217,8 +1210,6 @@ PR_WRITE_ERR:
     ''' examined, and they must include the "%".
     ''' </summary>
     Private Sub ProcessDualWrite(ByVal myWriteBox As String)
-        Dim myValue As Integer
-        Dim myValue2 As Integer
         Dim Temp As String
         On Error GoTo PR_WRITE_ERR
         If InStrRev(myWriteBox, "%", , CompareMethod.Text) >= 1 Then
@@ -1232,8 +1223,7 @@ PR_WRITE_ERR:
                         If InStr(Temp, "%", CompareMethod.Text) >= 1 Then
                             Temp = Left(Temp, InStr(Temp, "%") - 1)
                             If IsNumeric(Temp) Then
-                                myValue = CInt(Temp)
-                                Progression.PROGR_Writing1Value = myValue
+                                Progression.PROGR_Writing1Value = CInt(Temp)
                                 RaiseEvent WRD_OnProgressionChange(Progression.PROGR_ReadingValue, Progression.PROGR_ReadingTrackNumber, Progression.PROGR_ReadingTotalTracks, Progression.PROGR_ReadingDvdSection, Progression.PROGR_ReadingTotalDvdSections, Progression.PROGR_Writing1Value, Progression.PROGR_Writing2Value, Progression.PROGR_Writing1Speed)
                             End If
                         End If
@@ -1248,8 +1238,7 @@ PR_WRITE_ERR:
                         If InStr(Temp, "%", CompareMethod.Text) >= 1 Then
                             Temp = Left(Temp, InStr(Temp, "%") - 1)
                             If IsNumeric(Temp) Then
-                                myValue2 = CInt(Temp)
-                                Progression.PROGR_Writing2Value = myValue2
+                                Progression.PROGR_Writing2Value = CInt(Temp)
                                 RaiseEvent WRD_OnProgressionChange(Progression.PROGR_ReadingValue, Progression.PROGR_ReadingTrackNumber, Progression.PROGR_ReadingTotalTracks, Progression.PROGR_ReadingDvdSection, Progression.PROGR_ReadingTotalDvdSections, Progression.PROGR_Writing1Value, Progression.PROGR_Writing2Value, Progression.PROGR_Writing1Speed)
                             End If
                         End If
@@ -1289,7 +1278,6 @@ PR_WRITE_ERR:
     ''' the text, progress is reported as 100.
     ''' </summary>
     Private Sub ProcessWriteMusic(ByVal myMusicWriteBox As String)
-        Dim myValue As Integer
         Dim Temp As String
         Dim myFoundPosition As Integer
         Dim myCurrentPercentagePosition As Integer
@@ -1305,19 +1293,16 @@ PR_WRITE_ERR:
                 Temp = Right(Temp, If(Right(Temp, 3) = "100", 3, 2))
                 If IsNumeric(Left(Temp, 1)) Then
                     'First Case xx%
-                    myValue = CInt(Temp)
-                    Progression.PROGR_Writing1Value = myValue
+                    Progression.PROGR_Writing1Value = CInt(Temp)
                     RaiseEvent WRD_OnProgressionChange(Progression.PROGR_ReadingValue, Progression.PROGR_ReadingTrackNumber, Progression.PROGR_ReadingTotalTracks, Progression.PROGR_ReadingDvdSection, Progression.PROGR_ReadingTotalDvdSections, Progression.PROGR_Writing1Value, Progression.PROGR_Writing2Value, Progression.PROGR_Writing1Speed)
                 Else
                     If IsNumeric(Right(Temp, 1)) Then
                         'Second Case x% or Third Case x nm%
                         Temp = Right(Temp, 1)
-                        myValue = CInt(Temp)
-                        Progression.PROGR_Writing1Value = myValue
+                        Progression.PROGR_Writing1Value = CInt(Temp)
                         RaiseEvent WRD_OnProgressionChange(Progression.PROGR_ReadingValue, Progression.PROGR_ReadingTrackNumber, Progression.PROGR_ReadingTotalTracks, Progression.PROGR_ReadingDvdSection, Progression.PROGR_ReadingTotalDvdSections, Progression.PROGR_Writing1Value, Progression.PROGR_Writing2Value, Progression.PROGR_Writing1Speed)
                     Else
-                        myValue = 0
-                        Progression.PROGR_Writing1Value = myValue
+                        Progression.PROGR_Writing1Value = 0
                     End If
                 End If
             End If
@@ -1349,7 +1334,6 @@ PROC_MUSIC_ERROR:
     End Sub
 
     Private Sub ProcessWriteAdvancedMusic(ByVal myMusicWriteBox As String)
-        Dim myValue As Integer
         Dim Temp As String
         Dim myFoundPosition As Integer
         Dim myGreatestFoundPosition As Integer
@@ -1386,19 +1370,16 @@ PROC_MUSIC_ERROR:
                         Temp = Right(Temp, If(Right(Temp, 3) = "100", 3, 2))
                         If IsNumeric(Left(Temp, 1)) Then
                             'First Case xx%
-                            myValue = CInt(Temp)
-                            Progression.PROGR_Writing1Value = myValue
+                            Progression.PROGR_Writing1Value = CInt(Temp)
                             RaiseEvent WRD_OnProgressionChange(Progression.PROGR_ReadingValue, Progression.PROGR_ReadingTrackNumber, Progression.PROGR_ReadingTotalTracks, Progression.PROGR_ReadingDvdSection, Progression.PROGR_ReadingTotalDvdSections, Progression.PROGR_Writing1Value, Progression.PROGR_Writing2Value, Progression.PROGR_Writing1Speed)
                         Else
                             If IsNumeric(Right(Temp, 1)) Then
                                 'Second Case x% or Third Case x nm%
                                 Temp = Right(Temp, 1)
-                                myValue = CInt(Temp)
-                                Progression.PROGR_Writing1Value = myValue
+                                Progression.PROGR_Writing1Value = CInt(Temp)
                                 RaiseEvent WRD_OnProgressionChange(Progression.PROGR_ReadingValue, Progression.PROGR_ReadingTrackNumber, Progression.PROGR_ReadingTotalTracks, Progression.PROGR_ReadingDvdSection, Progression.PROGR_ReadingTotalDvdSections, Progression.PROGR_Writing1Value, Progression.PROGR_Writing2Value, Progression.PROGR_Writing1Speed)
                             Else
-                                myValue = 0
-                                Progression.PROGR_Writing1Value = myValue
+                                Progression.PROGR_Writing1Value = 0
                             End If
                         End If
                     End If
@@ -1487,7 +1468,7 @@ PROC_MUSIC_ERROR:
         Info = Info.OpenTextFile(Left(WinDir, 3) & "X_Copy_Info.txt")
         i = 0
         While Info.AtEndOfStream <> True
-            Temp = CStr(Info.ReadLine())
+            Temp = Info.ReadLine()
             If InStr(Temp, "Disc capacity is", CompareMethod.Text) >= 1 Then ProcessDiscCapacityInfo(Temp)
             If InStr(Temp, "DiscInfo::", CompareMethod.Text) >= 1 Then ProcessDiscLayoutInfo(Temp)
             If InStr(Temp, "Leadout starts at LBA", CompareMethod.Text) >= 1 Then ProcessLeadOutInfo(Temp)
@@ -1615,7 +1596,7 @@ PROC_MUSIC_ERROR:
     ''' Example: "... inserted disc type 3 ..." gives 3. The number must be followed by a space.
     ''' Otherwise the slice is empty and DiscType is 0.
     ''' </summary>
-    Private Function ProcessDiscType(ByVal StringToProcess As String)
+    Private Sub ProcessDiscType(ByVal StringToProcess As String)
         Dim Temp As String
         Temp = StringToProcess
         Temp = Right(StringToProcess, Len(Temp) - InStr(Temp, " inserted disc type", CompareMethod.Text))
@@ -1628,7 +1609,7 @@ PROC_MUSIC_ERROR:
         Else
             DiscStructure(0).DiscType = 0
         End If
-    End Function
+    End Sub
 
     ''' <summary>
     ''' Takes the word just before each label. Example: "... 359847 free sectors" gives "359847",
@@ -1636,7 +1617,7 @@ PROC_MUSIC_ERROR:
     ''' figure. A line without "free sectors" or "MB data" makes Left get a negative length and
     ''' raises.
     ''' </summary>
-    Private Function ProcessDiscCapacityInfo(ByVal StringToProcess As String)
+    Private Sub ProcessDiscCapacityInfo(ByVal StringToProcess As String)
         Dim Temp As String
         Temp = StringToProcess
         Temp = Left(Temp, InStr(Temp, "free sectors", CompareMethod.Text) - 2)
@@ -1654,9 +1635,9 @@ PROC_MUSIC_ERROR:
             Temp = Right(Temp, Len(Temp) - InStrRev(Temp, " ", , CompareMethod.Text))
             DiscStructure(0).FreeAudioVideoMB = Temp
         End If
-    End Function
+    End Sub
 
-    Private Function ProcessDiscLayoutInfo(ByVal StringToProcess As String)
+    Private Sub ProcessDiscLayoutInfo(ByVal StringToProcess As String)
         Dim Temp As String
         Temp = ""
         ' Skips a fixed 22-character prefix, then takes the text up to two characters before
@@ -1683,9 +1664,9 @@ PROC_MUSIC_ERROR:
         Temp = LTrim(Temp)
         Temp = RTrim(Temp)
         DiscStructure(0).NrTracks = Temp
-    End Function
+    End Sub
 
-    Private Function ProcessLeadOutInfo(ByVal StringToProcess As String)
+    Private Sub ProcessLeadOutInfo(ByVal StringToProcess As String)
         Dim Temp As String
         Temp = ""
         ' "Leadout starts at LBA" is 21 characters. Skipping 22 drops it and the following
@@ -1694,9 +1675,9 @@ PROC_MUSIC_ERROR:
         Temp = LTrim(Temp)
         Temp = RTrim(Temp)
         DiscStructure(0).LeadOutStart = Temp
-    End Function
+    End Sub
 
-    Private Function ProcessMsfLenghtInfo(ByVal StringToProcess As String)
+    Private Sub ProcessMsfLenghtInfo(ByVal StringToProcess As String)
         Dim Temp As String
         Temp = ""
         ' "Total MSF-Length of the disc is" is 31 characters. Skipping 32 drops it and the
@@ -1705,7 +1686,7 @@ PROC_MUSIC_ERROR:
         Temp = LTrim(Temp)
         Temp = RTrim(Temp)
         DiscStructure(0).MsfLenght = Temp
-    End Function
+    End Sub
 
     ''' <summary>
     ''' Appends one tab-separated track row at the first row whose Session is empty. Columns in
@@ -1713,7 +1694,7 @@ PROC_MUSIC_ERROR:
     ''' PreEmphasis, CopyAllowed, ISRC, with some columns in between skipped as marked below. ISRC
     ''' runs to the end of the line.
     ''' </summary>
-    Private Function ProcessDiscStructureInfo(ByVal StringToProcess As String)
+    Private Sub ProcessDiscStructureInfo(ByVal StringToProcess As String)
         Dim ThisTab As Integer
         Dim Temp As String
         Dim i As Integer
@@ -1828,13 +1809,13 @@ PROC_MUSIC_ERROR:
         Temp = LTrim(Temp)
         Temp = RTrim(Temp)
         DiscStructure(i).ISRC = Temp
-    End Function
+    End Sub
 
     ''' <summary>
     ''' Same parse as ProcessDiscCapacityInfo, for an empty disc's capacity line. Here "free
     ''' sectors" and "MB data" are matched case-sensitively.
     ''' </summary>
-    Private Function ProcessDiscEmptyInfo(ByVal StringToProcess As String)
+    Private Sub ProcessDiscEmptyInfo(ByVal StringToProcess As String)
         Dim Temp As String
         Temp = StringToProcess
         Temp = Left(Temp, InStr(Temp, "free sectors") - 2)
@@ -1852,7 +1833,7 @@ PROC_MUSIC_ERROR:
             Temp = Right(Temp, Len(Temp) - InStrRev(Temp, " ", , CompareMethod.Text))
             DiscStructure(0).FreeAudioVideoMB = Temp
         End If
-    End Function
+    End Sub
 
     ''' <summary>
     ''' Returns Nothing when the control cannot work. Otherwise the array always has at least one
@@ -1908,7 +1889,7 @@ PROC_MUSIC_ERROR:
         Info = FSOObject1.OpenTextFile(Left(WinDir, 3) & "X_Copy_Bus.txt")
         i = 0
         While Info.AtEndOfStream <> True
-            Temp = CStr(Info.ReadLine())
+            Temp = Info.ReadLine()
             If IsNumeric(Left(Temp, 1)) Then ProcessScanBus(Temp)
         End While
         Info.Close()
@@ -2027,7 +2008,7 @@ PS_SCAN_BUS:
         Info = FSOObject1.OpenTextFile(Left(WinDir, 3) & "X_Copy_Bus.txt")
         i = 0
         While Info.AtEndOfStream <> True
-            Temp = CStr(Info.ReadLine())
+            Temp = Info.ReadLine()
             If IsNumeric(Left(Temp, 1)) Then ProcessRecScanBus(Temp)
         End While
         Info.Close()
@@ -2148,7 +2129,7 @@ NO_ASPI:
         Info = FSOObject1.OpenTextFile(Left(WinDir, 3) & "X_Copy_Bus.txt")
         i = 0
         While Info.AtEndOfStream <> True
-            Temp = CStr(Info.ReadLine())
+            Temp = Info.ReadLine()
             If IsNumeric(Left(Temp, 1)) Then ProcessDeepScanBus(Temp)
         End While
         Info.Close()
@@ -2369,7 +2350,6 @@ NO_APP_PATH:
     Private Function GetOSVersion() As WRD_OsVersion
         On Error GoTo NO_OS_VERSION
         Dim ver As OperatingSystem = Environment.OSVersion
-        Dim verBuild As Version = ver.Version
         If ver.Platform = PlatformID.Win32NT Then
             Return WRD_OsVersion.WinNt
         End If
