@@ -498,12 +498,12 @@ NO_CLOSE_CONSOLE:
     Private Sub StartConsole()
         On Error GoTo NO_INIT_CONSOLE
         KillConsoleRegs()
-        x.StartInfo.FileName = ConsolePath
-        x.StartInfo.CreateNoWindow = True
-        x.StartInfo.UseShellExecute = True
-        x.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
-        x.Start()
-        x.PriorityClass = ProcessPriorityClass.Normal
+        ConsoleProcess.StartInfo.FileName = ConsolePath
+        ConsoleProcess.StartInfo.CreateNoWindow = True
+        ConsoleProcess.StartInfo.UseShellExecute = True
+        ConsoleProcess.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
+        ConsoleProcess.Start()
+        ConsoleProcess.PriorityClass = ProcessPriorityClass.Normal
         AuthenticateConsole("28071974")
         SaveSetting(myApp, mySectionEnum.Console, myKeyEnum.Client, ClientStatusEnum.Password)
         While GetSetting(myApp, mySectionEnum.Console, myKeyEnum.Server, ServerStatusEnum.Empty) <> ServerStatusEnum.PasswordOk
@@ -613,7 +613,7 @@ NO_READ_TURN:
             temp_FileName = Right(ImagePath, Len(ImagePath) - InStrRev(ImagePath, "\", , CompareMethod.Text))
             temp_FileName = Replace(temp_FileName, " ", "_", 1, , CompareMethod.Text)
             temp_FolderName = Left(ImagePath, InStrRev(ImagePath, "\", , CompareMethod.Text))
-            Dim SecondImagePath As String = ImagePath
+            Dim OriginalImagePath As String = ImagePath
             ImagePath = temp_FolderName & temp_FileName
             ' The caller learns the name actually used, since spaces in the file name become
             ' underscores.
@@ -628,7 +628,7 @@ NO_READ_TURN:
             ExecuteParameters.EXPARAM_ImagePath = temp_DriveName & temp_FileName
             ' True when the caller's path already is the drive-root temporary path. In that case
             ' the tool writes straight to the final place and nothing is moved afterwards.
-            If SecondImagePath = temp_DriveName & temp_FileName Then
+            If OriginalImagePath = temp_DriveName & temp_FileName Then
                 ProcessIsWorkingOnDefaultNames = True
             Else
                 ProcessIsWorkingOnDefaultNames = False
@@ -818,13 +818,13 @@ NO_READ_TURN:
         SaveSetting(myApp, mySectionEnum.Console, myKeyEnum.Client, ClientStatusEnum.Start)
         ' Console output is read on a second thread while this thread keeps pumping messages.
         ' Events raised by that thread run their handlers on it, not on the UI thread.
-        Dim p As New System.Threading.Thread(AddressOf ReadConsole)
-        p.Priority = ThreadPriority.Normal
-        p.Start()
-        p.Priority = ThreadPriority.Normal
+        Dim ReaderThread As New System.Threading.Thread(AddressOf ReadConsole)
+        ReaderThread.Priority = ThreadPriority.Normal
+        ReaderThread.Start()
+        ReaderThread.Priority = ThreadPriority.Normal
         ' DoEvents lets other UI messages run here, so callers can re-enter the control, for
         ' example through StopProject, while a project is still running.
-        While p.IsAlive
+        While ReaderThread.IsAlive
             Application.DoEvents()
         End While
         ' Shut the console down once the reader has seen JobDone (5).
@@ -1455,11 +1455,11 @@ PROC_MUSIC_ERROR:
         myCommand = "cmd /C " & InfoPath & " /ID=" & SafeCommandArg(BusId) & " /NOCONFIRM > " & Left(WinDir, 3) & "X_Copy_Info.txt"
         ' The shell call runs on its own thread and reads myCommand, so myCommand must be set
         ' before Start and left alone while the thread is alive.
-        Dim p As New System.Threading.Thread(AddressOf ExecuteScanDiscInfo)
-        p.Priority = ThreadPriority.Highest
-        p.Start()
-        p.Priority = ThreadPriority.Highest
-        While p.IsAlive
+        Dim InfoThread As New System.Threading.Thread(AddressOf ExecuteScanDiscInfo)
+        InfoThread.Priority = ThreadPriority.Highest
+        InfoThread.Start()
+        InfoThread.Priority = ThreadPriority.Highest
+        While InfoThread.IsAlive
             Application.DoEvents()
         End While
         Dim Temp As String

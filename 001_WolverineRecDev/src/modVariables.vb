@@ -4,6 +4,6 @@ Module modVariables
     ''' Created once on first module access; every caller shares this instance.
     ''' </summary>
     Public Main As New WolverineRecDev
-    Friend x As New Process
+    Friend ConsoleProcess As New Process
 
 End Module
