@@ -623,7 +623,7 @@ Public Class XProgressBar
         ' The stored Value is one above the percentage, so 0 to 100 maps to 2 to 101 and a call
         ' with 40 colours dot 41. Values(1) is never coloured here and keeps the colour from
         ' StartUp.
-        Value = Int(NewValue) + 1
+        Value = NewValue + 1
         ' Only this one dot gets the new colour; lower dots keep whatever colour they were given
         ' before.
         Values(Value).ForeColor = ValueColor
